@@ -71,7 +71,15 @@ Public Class ucButton
 
     Dim OldWaveObject As UnmanagedMemoryStream
 
-    Public AutoRefresh As Boolean
+    Property AutoRefresh As Boolean
+        Get
+            Return m_AutoRefresh
+        End Get
+        Set(ByVal value As Boolean)
+            m_AutoRefresh = value
+            RefreshButton()
+        End Set
+    End Property
 
     Public Event BeforeValueChanged(ByVal sender As Object, ByVal NewValue As Single, ByRef Cancel As Boolean, ByVal FromExternal As Boolean)
     Public Event ValueChanged(ByVal sender As Object, ByVal NewValue As Single, ByVal FromExternal As Boolean)
@@ -743,16 +751,16 @@ Public Class ucButton
             If m_UserMin = -1 Then
                 MarkerLbound = 0
             Else
-                ' The marker pixel is (Width-1)/(Max-Min)*UserMin. With Width 101, range 0..100
-                ' and UserMin 20, this gives 20, then 21 after the one-pixel offset.
-                MarkerLbound = CInt((Me.Width - 1) / ValDelta() * m_UserMin)
+                ' The marker pixel is (Width-1)/(Max-Min)*(UserMin-Min). With Width 101, range
+                ' 0..100 and UserMin 20, this gives 20, then 21 after the one-pixel offset.
+                MarkerLbound = CInt((Me.Width - 1) / ValDelta() * (m_UserMin - m_Min))
                 MarkerLbound = MarkerLbound + 1
             End If
             If m_UserMax = -1 Then
                 MarkerUbound = Me.Width
 
             Else
-                MarkerUbound = CInt((Me.Width - 1) / ValDelta() * m_UserMax)
+                MarkerUbound = CInt((Me.Width - 1) / ValDelta() * (m_UserMax - m_Min))
             End If
 
 
@@ -769,7 +777,7 @@ Public Class ucButton
             If m_UserMin = -1 Then
                 MarkerLbound = 0
             Else
-                MarkerLbound = CInt((Me.Width - 1 - 2) / ValDelta() * m_UserMin)
+                MarkerLbound = CInt((Me.Width - 1 - 2) / ValDelta() * (m_UserMin - m_Min))
             End If
             ' The fill is inset by one pixel on each side. With Width 104, range 0..100 and value
             ' 50, 101/100*50 = 50.5, which CInt rounds to 50.
@@ -962,6 +970,11 @@ Public Class ucButton
     End Sub
 
 
+    Private Sub pic_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        OldMousePos = e.Location
+        ucButton_MouseDown(sender, e)
+    End Sub
+
     Private Sub pic_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pic.MouseMove
         Dim MouseOverProgressbar As Boolean
         ' The bottom ProgressBarHeight pixels count as the bar.
@@ -1085,7 +1098,7 @@ Public Class ucButton
             Str = ValToolStripMenuItem.Text
             ' Only the first character is checked. "1a" passes, and Val reads the leading digits
             ' as 1.
-            If Char.IsLetter(CChar(Str)) Then Exit Sub
+            If Str = "" OrElse Char.IsLetter(CChar(Str)) Then Exit Sub
 
             ' The caret and selection are saved because setting Value can repaint the box and
             ' reset its text.
@@ -1134,7 +1147,7 @@ Public Class ucButton
         ' "-0" is read as -1, the "no user limit" marker.
         If MyText = "-0" Then MyText = "-1"
 
-        If Char.IsLetter(CChar(MyText)) Then Exit Sub
+        If MyText = "" OrElse Char.IsLetter(CChar(MyText)) Then Exit Sub
         ' The UserMax setter clamps the typed value into Min..Max.
         Me.UserMax = CSng(Val(MyText))
     End Sub
@@ -1153,7 +1166,7 @@ Public Class ucButton
         Dim MyText As String = MinToolStripMenuItem.Text
         If MyText = "-0" Then MyText = "-1"
 
-        If Char.IsLetter(CChar(MyText)) Then Exit Sub
+        If MyText = "" OrElse Char.IsLetter(CChar(MyText)) Then Exit Sub
         ' The UserMin setter clamps the typed value into Min..Max.
         Me.UserMin = CSng(Val(MyText))
     End Sub
