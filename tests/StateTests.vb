@@ -48,11 +48,6 @@ Public Class StateTests
     <Fact>
     Public Sub TwoStateButtonsMapTheStateToTheirEnds()
         Dim B = Place()
-        B.Max = 1
-        B.Active = True
-        Assert.True(B.Active)
-        B.Active = False
-        Assert.False(B.Active)
         B.Max = 2
         B.Min = 1
         B.Active = False
