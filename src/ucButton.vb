@@ -342,7 +342,6 @@ Public Class ucButton
             ' clamped result of exactly -1 also reads as no limit.
             If value = -1 Then
 
-                m_UserMax = value
             Else
                 If value > m_Max Then value = m_Max
                 If value < m_Min Then value = m_Min
@@ -363,7 +362,6 @@ Public Class ucButton
         Set(ByVal value As Single)
             If value = -1 Then
 
-                m_UserMin = value
             Else
                 If value > m_Max Then value = m_Max
                 If value < m_Min Then value = m_Min
@@ -813,9 +811,10 @@ Public Class ucButton
             ' While the mouse is over the bar, an outline is drawn with the moving diagonal
             ' texture.
             If m_MouseOverActive And m_MouseOverProgressbarActive Then
-                Dim MyTexture As New TextureBrush(GetNewTexture)
-                LineRectangle = New Rectangle(0, Me.Height - m_ProgressBarHeight + 1, Me.Width - 1, m_ProgressBarHeight - 2 - 1)
-                G.DrawRectangle(New Pen(MyTexture), LineRectangle)
+                Using MyTexture As New TextureBrush(GetNewTexture), MyPen As New Pen(MyTexture)
+                    LineRectangle = New Rectangle(0, Me.Height - m_ProgressBarHeight + 1, Me.Width - 1, m_ProgressBarHeight - 2 - 1)
+                    G.DrawRectangle(MyPen, LineRectangle)
+                End Using
             End If
 
 
@@ -904,6 +903,7 @@ Public Class ucButton
             BmpTexture.SetPixel(1, 2, C)
             BmpTexture.SetPixel(2, 3, C)
         End If
+        If BlinkBitmap(BlinkIndex) IsNot Nothing Then BlinkBitmap(BlinkIndex).Dispose()
         BlinkBitmap(BlinkIndex) = BmpTexture
         Return BmpTexture
     End Function
@@ -944,8 +944,10 @@ Public Class ucButton
     End Sub
 
     Private Sub ucButton_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
-        ' Clearing the image makes RefreshButton create one at the new size.
+        ' Clearing the image makes RefreshButton create one at the new size. The old one is released.
+        Dim OldImage As Image = pic.Image
         pic.Image = Nothing
+        If OldImage IsNot Nothing Then OldImage.Dispose()
         RefreshButton()
     End Sub
 
