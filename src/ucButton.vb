@@ -706,7 +706,6 @@ Public Class ucButton
                     Str = Math.Round(PaintValue, DecimalPaintCount).ToString
                 End If
                 'Create Output:
-                Dim MyInt As String = Str
                 RaiseEvent BeforeValueIsPainted(Me, Str)
 
                 ' This runs after BeforeValueIsPainted, so an inactive button shows
