@@ -27,7 +27,7 @@ Public Class ucButton
     Dim m_Active As Boolean
     Dim m_Min As Single = 0
     Dim m_Max As Single = 100
-    Dim m_OptionalOffText As Object = ""
+    Dim m_OptionalOffText As String = ""
     Dim m_ProgressBitmapOn As Bitmap
     Dim m_ProgressBitmapOff As Bitmap
     Dim OldMousePos As Point
@@ -424,7 +424,7 @@ Public Class ucButton
 
     Property OptionalOffText As String
         Get
-            Return CStr(m_OptionalOffText)
+            Return m_OptionalOffText
         End Get
         Set(ByVal value As String)
             m_OptionalOffText = value
