@@ -953,7 +953,7 @@ Public Class ucButton
     ''' <summary>
     ''' The wheel acts only while the mouse is over the control. Two-state buttons ignore it.
     ''' </summary>
-    Private Sub pic_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseWheel
+    Private Sub ucButton_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseWheel
         If Not m_MouseOverActive Then Exit Sub
         Dim DoMouseWheelMask As Boolean = Abs(m_Max - m_Min) = 1
         Dim NewStep As Single
